@@ -32,11 +32,16 @@ Public Class BillingParticularTests
         Query(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "schema.sql")))
     End Sub
 
-    Private Shared Function Query(ByVal sql As String) As DataTable
+    ''' <summary>Runs the SQL on the scratch database, with the values bound to its ? in order.</summary>
+    Private Shared Function Query(ByVal sql As String, ByVal ParamArray values() As Object) As DataTable
         Using connection As New SqliteConnection("Data Source=clinic.db")
             connection.Open()
+            Dim command As New SqliteCommand(sql, connection)
+            For Each value As Object In values
+                command.Parameters.Add(New SqliteParameter() With {.Value = value})
+            Next
             Dim table As New DataTable()
-            table.Load(New SqliteCommand(sql, connection).ExecuteReader())
+            table.Load(command.ExecuteReader())
             Return table
         End Using
     End Function
@@ -70,7 +75,7 @@ Public Class BillingParticularTests
 
     <Fact>
     Public Sub RejectedLoginWritesNothing()
-        Query("insert into Patient_Particular (Patient_ID, [I/C No]) values (7, '" & Patient & "')")
+        Query("insert into Patient_Particular (Patient_ID, [I/C No]) values (?, ?)", 7, Patient)
         Dim data As New DataSet()
         data.ReadXml(TestService.DataFile)
         data.Tables("Clinic").Rows(0)("Password") = "changed at the clinic"
@@ -95,8 +100,8 @@ Public Class BillingParticularTests
     <InlineData("I/C No")>
     <InlineData("ID No")>
     Public Sub SubmitUpdatesTheEmployerThatIsThereAndInsertsTheOther(ByVal icColumn As String)
-        Query("insert into Patient_Particular (Patient_ID, [" & icColumn & "]) values (7, '" & Patient & "')")
-        Query("insert into BillingPart (Patient_ID, Billing_Company, EmployeeName, RemainCredit, Valid) values (7, 'Sinar Holdings', 'old name', 999, 0)")
+        Query("insert into Patient_Particular (Patient_ID, [" & icColumn & "]) values (?, ?)", 7, Patient)
+        Query("insert into BillingPart (Patient_ID, Billing_Company, EmployeeName, RemainCredit, Valid) values (?, ?, ?, ?, ?)", 7, "Sinar Holdings", "old name", 999, False)
         Dim form As New BillingParticular()
 
         Assert.Equal("Record updated for IC/ID no : " & Patient, Submit(form, Patient))
